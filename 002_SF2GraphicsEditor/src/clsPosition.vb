@@ -45,7 +45,7 @@ Public Class clsPosition
     ''' <value>Tiles of the position</value>
     ''' <returns>Tiles of the position</returns>
     ''' <remarks>Returns nothing if no tile can be found</remarks>
-    Default Public ReadOnly Property Tiles(ByVal pintX As Integer, ByVal pintY As Integer) As clsTile
+    Default Public ReadOnly Property Item(ByVal pintX As Integer, ByVal pintY As Integer) As clsTile
         Get
             For Each objSprite As clsSprite In Me.clstSprites
                 For Each objTile As clsTile In objSprite.Tiles
@@ -65,7 +65,7 @@ Public Class clsPosition
     ''' <value>Tiles of the position</value>
     ''' <returns>Tiles of the position</returns>
     ''' <remarks>Returns nothing if no tile can be found</remarks>
-    Default Public ReadOnly Property Tiles(ByVal plngTileIndex As Long) As clsTile
+    Default Public ReadOnly Property Item(ByVal plngTileIndex As Long) As clsTile
         Get
             ' The index counts tiles across all sprites in list order. For example, with sprites
             ' of 3 and 2 tiles, index 4 is the second tile of the second sprite. A negative or too

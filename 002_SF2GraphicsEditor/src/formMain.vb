@@ -1140,7 +1140,7 @@ Public Class formMain
                 Next
                 ' The file is named after the character, and the import finds the character by
                 ' that name.
-                exportBitmap.Save(SFD.SelectedPath & "\" & pCharacter.CharacterName & ".bmp")
+                exportBitmap.Save(IO.Path.Combine(SFD.SelectedPath, pCharacter.CharacterName & ".bmp"))
 
             Next pCharacter
         End If
@@ -1169,7 +1169,7 @@ Public Class formMain
             For Each curCharacter In gCharacters
                 ' The part of the file name before the first dot must equal a CharacterName
                 ' exactly, as the per-character export writes it.
-                If (curCharacter.CharacterName = Split(Split(SFD.FileName, "\")(UBound(Split(SFD.FileName, "\"))), ".")(0)) Then
+                If (curCharacter.CharacterName = Split(IO.Path.GetFileName(SFD.FileName), ".")(0)) Then
                     pcharCharacter = curCharacter : Exit For
                 End If
             Next curCharacter
