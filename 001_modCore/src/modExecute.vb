@@ -13,8 +13,8 @@ Public Module modExecute
             ByVal dwCreationFlags As Long, _
             ByVal lpEnvironment As Long, _
             ByVal lpCurrentDirectory As Long, _
-            ByVal lpStartupInfo As STARTUPINFO, _
-            ByVal lpProcessInformation As PROCESS_INFORMATION) As Long
+            ByRef lpStartupInfo As STARTUPINFO, _
+            ByRef lpProcessInformation As PROCESS_INFORMATION) As Long
 
     Private Declare Function CloseHandle Lib "kernel32" _
             (ByVal hObject As Long) As Long
@@ -110,7 +110,7 @@ Public Module modExecute
     ''' <summary>
     ''' Wait For A Program With Logging Options
     ''' </summary>
-    Public Function ShellAndWait(ByVal tShellAndWait As udtShellAndWait) As Boolean
+    Public Function ShellAndWait(ByRef tShellAndWait As udtShellAndWait) As Boolean
 
         Dim lRetVal As Long
         Dim lMS As Long
@@ -270,12 +270,12 @@ Terminate:
         oFS.Close()
 
         lRetVal = FindExecutable(sHtmFile, sDirectory, sResult)
-        ' FindExecutable returns a value above 32 on success. Trim drops the space padding around
-        ' the path.
+        ' FindExecutable returns a value above 32 on success. The path ends at the Chr(0) it
+        ' writes, and Trim drops the space padding around it.
         If lRetVal <= 32 Or String.IsNullOrEmpty(sResult) Then
             GetBrowserExe = ""
         Else
-            GetBrowserExe = Trim(sResult)
+            GetBrowserExe = Trim(Split(sResult, Chr(0))(0))
         End If
         ' Runs on both branches, so the temporary file is always removed once the lookup returns.
         Kill(sHtmFile)

@@ -272,18 +272,18 @@ Public Module modFileDIR
                             If sLines(iSetCount) <> "" Then
                                 sLine = Split(sLines(iSetCount), "=")
                                 ' Only lines with exactly one "=" are stored. A value containing
-                                ' "=" splits into more parts and is not added.
+                                ' "=" splits into more parts and ends the read with an error.
                                 If UBound(sLine) = 1 Then
                                     lclsINISections(lclsINISections.Count - 1).AddSetting(New clsINISetting(sLine(0), sLine(1)))
                                 Else
                                     'ERROR
-                                    ReadINI = New clsError(True, Nothing, "INI line does not contain '='")
+                                    Return New clsError(True, Nothing, "INI line does not contain '='")
                                 End If
                             End If
                         Next iSetCount
                     Else
                         'error
-                        ReadINI = New clsError(True, Nothing, "INI File corrupt.  Section header missing ]")
+                        Return New clsError(True, Nothing, "INI File corrupt.  Section header missing ]")
                     End If
                 Next iSectCount
                 ReadINI = New clsError(False, Nothing, lclsINISections)
