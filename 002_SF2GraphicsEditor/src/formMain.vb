@@ -487,11 +487,14 @@ Public Class formMain
 
     End Sub
 
-    Private Sub WriteCharacterData()
+    Private Sub WriteCharacterData(ByVal pcharCharacter As clsCharacter)
 
         Dim curAddressOffset As Integer
 
         For Each curCharacter In gCharacters
+            ' Only the given character: Ken and Ryu share tile addresses, and the other's copies
+            ' must not overwrite its tiles.
+            If curCharacter IsNot pcharCharacter Then Continue For
             'Positions first
             For Each curPosition In curCharacter.Positions
 
@@ -662,13 +665,11 @@ Public Class formMain
         Dim i As Integer, x As Integer, y As Integer
         Dim bol0 As Boolean, bol1 As Boolean, bol2 As Boolean, bol3 As Boolean
         Dim pbmpPattern As Bitmap = picEdit.Image
-        ' These lookups run before the image check, so mintTileIndex must name a tile of the
-        ' current position when the button is pressed.
-        Dim pbolMirrorHorizontal As Boolean = gCharacters.Item(mintCharacterIndex).Positions.Item(mintPositionIndex).Item(mintTileIndex).MirrorHorizontal
-        Dim pbolMirrorVertical As Boolean = gCharacters.Item(mintCharacterIndex).Positions.Item(mintPositionIndex).Item(mintTileIndex).MirrorVertical
         Dim pbytPaletteIndex As Byte       'value of current color
 
         If Not (picEdit.Image Is Nothing) Then
+            Dim pbolMirrorHorizontal As Boolean = gCharacters.Item(mintCharacterIndex).Positions.Item(mintPositionIndex).Item(mintTileIndex).MirrorHorizontal
+            Dim pbolMirrorVertical As Boolean = gCharacters.Item(mintCharacterIndex).Positions.Item(mintPositionIndex).Item(mintTileIndex).MirrorVertical
             For x = 0 To 7
                 For y = 0 To 7
                     ' The edit image is 240 pixels wide, 30 per tile pixel, so x * 30 samples the
@@ -933,10 +934,10 @@ Public Class formMain
         pint1 = Int(pintX / pintSnap) * pintSnap
         pint2 = Int(pintY / pintSnap) * pintSnap
 
-        ' The check uses the raw mouse point. A drag outside picEdit can report negative or
-        ' too-large coordinates, and these are ignored.
-        If (pintX >= 0 And pintX < picEdit.Width) And _
-           (pintY >= 0 And pintY < picEdit.Height) Then
+        ' The check uses the raw mouse point. A point off the edit image, from a drag outside
+        ' picEdit or from the box's area beyond the image, is ignored.
+        If (pintX >= 0 And pintX < pbmpPattern.Width) And _
+           (pintY >= 0 And pintY < pbmpPattern.Height) Then
 
             For i = pint1 To pint1 + (pintSnap - 1)
                 For y = pint2 To pint2 + (pintSnap - 1)
@@ -1226,7 +1227,7 @@ Public Class formMain
                 Next pPosition
 
                 'Write the data to data file
-                Call WriteCharacterData()
+                Call WriteCharacterData(pcharCharacter)
 
                 'Redraw
                 Call DrawPosition()

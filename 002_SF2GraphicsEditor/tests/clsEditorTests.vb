@@ -184,6 +184,25 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
+    Public Sub E5_PaintOffTheImageAndCommitWithNoTileDoNothing()
+        Using frm As formMain = StartEditor(clsTestROM.WriteFile(), 8, 3)
+            Raise(TileBox(frm, 0), "OnClick", EventArgs.Empty)
+            Raise(frm.tlpEditColorChoices.Controls("picEditColor5"), "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+            ' The box may be laid out larger than its 240x240 image; X = 245 lies in the box only
+            frm.picEdit.Width = Math.Max(frm.picEdit.Width, 280)
+            Dim lstBefore As List(Of Color) = Pixels(frm.picEdit.Image)
+            Raise(frm.picEdit, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 245, 10, 0))
+            Raise(frm.picEdit, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 245, 10, 0))
+            Assert.Equal(lstBefore, Pixels(frm.picEdit.Image))
+            ' Another position clears the tile selection
+            frm.cboPosition.SelectedIndex = 1
+            Dim abytBefore As Byte() = gabytFileData.Clone()
+            frm.btnCommit.PerformClick()
+            Assert.Equal(abytBefore, gabytFileData)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub E6_ColourDialogChangesThePaletteEntry()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile(), 4, 0, 2)
             Dim strClamped As String() = Nothing
@@ -326,13 +345,15 @@ Public Class clsEditorTests
     <Fact>
     Public Sub E12_ImportedSheetRewritesThatCharactersTiles()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile())
-            Dim strSheet As String = IO.Path.Combine(ExportSheets(frm), "Chun Li.bmp")
-            ' Chun Li's position 0, 8x8 sprite: two pixels to the next colour of palette A
-            Dim objSprite As clsSprite = gCharacters(2).Positions(0).Sprites(1)
+            Dim strSheet As String = IO.Path.Combine(ExportSheets(frm), "Ken.bmp")
+            ' Ken's position 0, 8x8 sprite: two pixels to the next colour of palette A. Ryu, written
+            ' after Ken, shares Ken's tile addresses.
+            Dim objSprite As clsSprite = gCharacters(0).Positions(0).Sprites(1)
             Dim objTile As clsTile = objSprite.Tiles(0)
-            Dim lstPalette As List(Of Color) = gCharacters(2).PaletteA
+            Assert.Equal(objTile.MemoryAddress, gCharacters(1).Positions(0).Sprites(1).Tiles(0).MemoryAddress)
+            Dim lstPalette As List(Of Color) = gCharacters(0).PaletteA
             Dim bmpExpected As Bitmap = ConvertDatatoTile(objTile, lstPalette)
-            Dim strChanged As String = IO.Path.Combine(IO.Path.GetDirectoryName(strSheet), "new", "Chun Li.sheet.bmp")
+            Dim strChanged As String = IO.Path.Combine(IO.Path.GetDirectoryName(strSheet), "new", "Ken.sheet.bmp")
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strChanged))
             Using bmpSheet As New Bitmap(strSheet)
                 For Each pntPixel As Point In {New Point(1, 2), New Point(6, 5)}
@@ -342,6 +363,8 @@ Public Class clsEditorTests
                 Next
                 bmpSheet.Save(strChanged, Imaging.ImageFormat.Bmp)
             End Using
+            ' An earlier import of Ryu's sheet does not overwrite the later import of Ken's
+            Assert.Empty(ImportSheet(frm, IO.Path.Combine(IO.Path.GetDirectoryName(strSheet), "Ryu.bmp")))
             Dim abytBefore As Byte() = gabytFileData.Clone()
             Assert.Empty(ImportSheet(frm, strChanged))
             Dim lstChanged As List(Of Integer) = Enumerable.Range(0, abytBefore.Length).Where(Function(i) abytBefore(i) <> gabytFileData(i)).ToList()
