@@ -154,6 +154,7 @@ Public Module modExecute
             'When complete, close the process handle
         Loop Until lRetVal <> WAIT_TIMEOUT
 
+        Call CloseHandle(tShellAndWait.tProcess.hThread)
         'Close Process Handle - As Process Already Terminated
         lRetVal = CloseHandle(tShellAndWait.tProcess.hProcess)
 
@@ -173,7 +174,7 @@ Public Module modExecute
             Call KillLogFileIfTooBig(tShellAndWait)
             Dim oFS As System.IO.StreamWriter
             oFS = My.Computer.FileSystem.OpenTextFileWriter(tShellAndWait.sLogFile, True)
-            oFS.Write(String.Format(tShellAndWait.dStart.ToString, "general date") + ", " + String.Format(tShellAndWait.dFinish.ToString, "general date") + ", " + String.Format(tShellAndWait.dDiff.ToString, "Hh.Nn.Ss") + " " + tShellAndWait.sCommand)
+            oFS.WriteLine(Format(tShellAndWait.dStart, "General Date") + ", " + Format(tShellAndWait.dFinish, "General Date") + ", " + tShellAndWait.dDiff.ToString("hh\.mm\.ss") + " " + tShellAndWait.sCommand)
             oFS.Close()
         End If
 Terminate:
@@ -201,7 +202,7 @@ Terminate:
             Call KillLogFileIfTooBig(tShellAndWait)
             Dim oFS As System.IO.StreamWriter
             oFS = My.Computer.FileSystem.OpenTextFileWriter(tShellAndWait.sLogFile, True)
-            oFS.Write(String.Format(Now, "general date") + String.Format(tShellAndWait.dTerminated, "general date") + ", Forced Termination")
+            oFS.WriteLine(Format(Now, "General Date") + ", " + Format(tShellAndWait.dTerminated, "General Date") + ", Forced Termination")
             oFS.Close()
         End If
 Terminate:

@@ -138,6 +138,7 @@ Public Module modFileDIR
         Catch ex As Exception
             GetAllFileData = New clsError(True, ex, "")
         End Try
+        sr.Close()
     End Function
 
     ''' <summary>

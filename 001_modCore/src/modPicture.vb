@@ -184,6 +184,8 @@ Public Module modPicture
         g = Graphics.FromImage(ResizeImagePixelated)
         g.InterpolationMode = InterpolationMode.NearestNeighbor
         g.DrawImage(bmpSource, rectDest, rectSource, GraphicsUnit.Pixel)
+        g.Dispose()
+        bmpSource.Dispose()
 
     End Function
 
@@ -236,6 +238,7 @@ Public Module modPicture
         'draw destination bitmap
         Dim gp As Graphics = Graphics.FromImage(bmpDest)
         gp.DrawImage(pbmpSource, prectDest, prectSource, GraphicsUnit.Pixel)
+        gp.Dispose()
 
         ImageSubset = bmpDest
 
@@ -337,9 +340,9 @@ Public Module modPicture
     Public Sub ConvertToRGB(ByVal Color As Long, ByRef R As Integer, ByRef G As Integer, ByRef B As Integer)
         ' Color 00BBGGRR
 
-        R = (Color And &HFF0000) / &H10000
+        R = Color And &HFF ' Extract lowest byte
         G = (Color And &HFF00) / &H100 ' Extract next byte
-        B = Color And &HFF ' Extract lowest byte
+        B = (Color And &HFF0000) / &H10000
 
     End Sub
 
@@ -422,7 +425,7 @@ Public Module modPicture
 
         If intColor <> pintIgnorePixel Then
             sngW12 = intColor * sngWeight
-            If intCount > 0 Then intCount += 1
+            intCount += 1
         End If
 
         'W21
@@ -433,7 +436,7 @@ Public Module modPicture
 
         If intColor <> pintIgnorePixel Then
             sngW21 = intColor * sngWeight
-            If intCount > 0 Then intCount += 1
+            intCount += 1
         End If
 
         'W22
@@ -444,7 +447,7 @@ Public Module modPicture
 
         If intColor <> pintIgnorePixel Then
             sngW22 = intColor * sngWeight
-            If intCount > 0 Then intCount += 1
+            intCount += 1
         End If
 
         If intCount <> 0 Then
@@ -457,7 +460,7 @@ Public Module modPicture
     End Function
 
     Private Function GetEncoder(ByVal format As ImageFormat) As ImageCodecInfo
-        Dim codecs As ImageCodecInfo() = ImageCodecInfo.GetImageDecoders()
+        Dim codecs As ImageCodecInfo() = ImageCodecInfo.GetImageEncoders()
 
         For Each codec As ImageCodecInfo In codecs
             If codec.FormatID = format.Guid Then

@@ -22,12 +22,13 @@ Public Class clsExecuteTests
         Assert.Equal("done", IO.File.ReadAllText(strOut).Trim())
         Assert.False(tShell.bShellAndWaitRunning)
         Assert.InRange(tShell.dDiff.TotalSeconds, 0.9, 30)
-        Assert.EndsWith(" " & tShell.sCommand, IO.File.ReadAllText(strLog))
+        ' One line: start, finish, duration as hh.mm.ss, command
+        Assert.Equal(Format(tShell.dStart, "General Date") & ", " & Format(tShell.dFinish, "General Date") & ", " & tShell.dDiff.ToString("hh\.mm\.ss") & " " & tShell.sCommand & Environment.NewLine, IO.File.ReadAllText(strLog))
         ' A log past lMaxSize is deleted before the next entry
         tShell.lMaxSize = 10
         tShell.sCommand = "true"
         Assert.True(ShellAndWait(tShell))
-        Assert.EndsWith(" true", IO.File.ReadAllText(strLog))
+        Assert.EndsWith(" true" & Environment.NewLine, IO.File.ReadAllText(strLog))
         Assert.DoesNotContain("done", IO.File.ReadAllText(strLog))
     End Sub
 

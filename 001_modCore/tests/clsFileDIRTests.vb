@@ -15,6 +15,8 @@ Public Class clsFileDIRTests
         Assert.False(DirectoryExists(strFile & ".gone"))
         Assert.Equal(New Byte() {65, 0, 66, 10}, GetAllFileData(strFile).ReturnData)
         Assert.Equal("A" & Chr(0) & "B" & vbLf, GetAllFileData(strFile, False).ReturnData)
+        ' The file is closed again: a reader that shares nothing can open it
+        IO.File.Open(strFile, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None).Close()
         Assert.Equal("A" & Chr(0) & "B" & vbLf, GetAllBinaryData(strFile).ReturnData)
         Dim objMissing As clsError = GetAllBinaryData(strFile & ".gone")
         Assert.True(objMissing.HasError)

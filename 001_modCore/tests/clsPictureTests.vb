@@ -59,8 +59,9 @@ Public Class clsPictureTests
         Assert.Equal(Color.FromArgb(255, 113, 113, 113), bmpGray.GetPixel(1, 0))
         Assert.Equal(510, GetPixelDifference(Color.FromArgb(255, 0, 0), Color.FromArgb(0, 0, 255)))
         Dim intR, intG, intB As Integer
+        ' 00BBGGRR: red is the lowest byte
         ConvertToRGB(&H112233, intR, intG, intB)
-        Assert.Equal({&H11, &H22, &H33}, {intR, intG, intB})
+        Assert.Equal({&H33, &H22, &H11}, {intR, intG, intB})
         ' Bilinear: 0.25 of each of 100, 200, 100, 200
         Dim bmp As New Bitmap(2, 2)
         For Each pnt As Point In {New Point(0, 0), New Point(0, 1)} : bmp.SetPixel(pnt.X, pnt.Y, Color.FromArgb(100, 100, 100)) : Next
@@ -68,6 +69,7 @@ Public Class clsPictureTests
         Assert.Equal(150.0F, InterpolateGrayPixel(bmp, 0.5, 0.5))
         ' The ignored value is left out, and -1 when no pixel counts
         Assert.Equal(100.0F, InterpolateGrayPixel(bmp, 0.5, 0.5, 200))
+        Assert.Equal(200.0F, InterpolateGrayPixel(bmp, 0.5, 0.5, 100))
         Assert.Equal(-1.0F, InterpolateGrayPixel(ImageToGrayScale(New Bitmap(2, 2)), 0.5, 0.5, 0))
     End Sub
 
