@@ -816,11 +816,14 @@ Public Class formMain
 
                 pbmpPiece = ConvertDatatoTile(pTile, pLinkedList)
                 pPic.Image = modCore.modPicture.ResizeImagePixelatedTrue(pbmpPiece, 5)
+                pbmpPiece.Dispose()
 
                 If (gbolSpriteGrid = True) Then
                     'Draw the sprite grid on the picture
                     Dim prect As Rectangle
                     Dim pgrfx As Graphics = Graphics.FromImage(pPic.Image)
+                    Dim pbrush As New SolidBrush(Color.FromArgb(255, 0, 200, 0))
+                    Dim ppen As New Pen(pbrush, 1)
 
                     ' For a multi-tile sprite, each of the first four tiles shifts its rectangle
                     ' by 1 px so that two edges fall outside the 40-px image. For example, i2 = 1
@@ -842,13 +845,16 @@ Public Class formMain
                         If pSprite.MirrorHorizontal Then prect = New Rectangle(-prect.Left, prect.Top, prect.Width, prect.Height)
                         If pSprite.MirrorVertical Then prect = New Rectangle(prect.Left, -prect.Top, prect.Width, prect.Height)
 
-                        pgrfx.DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(255, 0, 200, 0)), 1), prect)
+                        pgrfx.DrawRectangle(ppen, prect)
 
                     Else
                         prect = New Rectangle(1, 1, pPic.Width - 3, pPic.Height - 3)
-                        pgrfx.DrawRectangle(New Pen(New SolidBrush(Color.FromArgb(255, 0, 200, 0)), 1), prect)
+                        pgrfx.DrawRectangle(ppen, prect)
 
                     End If
+                    ppen.Dispose()
+                    pbrush.Dispose()
+                    pgrfx.Dispose()
 
                 End If
 
@@ -1089,6 +1095,8 @@ Public Class formMain
         Dim exportBitmap As Bitmap
         Dim pgrfx As Drawing.Graphics
         Dim pbmpTile As Bitmap
+        Dim pbrush As New SolidBrush(Color.Black)
+        Dim ppen As New Pen(pbrush, 1)
 
         function_result = SFD.ShowDialog()
         If function_result = Windows.Forms.DialogResult.OK And Not SFD.SelectedPath = "" Then
@@ -1103,7 +1111,7 @@ Public Class formMain
                 Dim y As Integer = 0
 
                 For Each pPosition In pCharacter.Positions
-                    pgrfx.DrawRectangle(New Pen(New SolidBrush(Color.Black), 1),
+                    pgrfx.DrawRectangle(ppen,
                     New Rectangle(x, y, pintWidth, pintHeight))
 
                     For Each pSprite In pPosition.Sprites
@@ -1128,6 +1136,7 @@ Public Class formMain
 
                                 Next
                             Next
+                            pbmpTile.Dispose()
                         Next
                     Next
 
@@ -1142,9 +1151,13 @@ Public Class formMain
                 ' The file is named after the character, and the import finds the character by
                 ' that name.
                 exportBitmap.Save(IO.Path.Combine(SFD.SelectedPath, pCharacter.CharacterName & ".bmp"))
+                pgrfx.Dispose()
+                exportBitmap.Dispose()
 
             Next pCharacter
         End If
+        ppen.Dispose()
+        pbrush.Dispose()
 
 
     End Sub
@@ -1187,6 +1200,7 @@ Public Class formMain
                 MsgBox("Import file is not the correct size (" & 64 * 4 * 16 & "," & 64 * 4 * 10 & ")" & vbCrLf & vbCrLf & _
                        "imported image width: " & pbmp.Width & vbCrLf & _
                        "imported image height: " & pbmp.Height, 0)
+                pbmp.Dispose()
                 Exit Sub
             Else
 
@@ -1210,6 +1224,7 @@ Public Class formMain
                                                   y + pintHeight / 2 - v.Y + pTile.Location.Y, 8, 8))
 
                             WriteTiletoData(pTile, pbmpQ, pcharCharacter.PaletteA, area0)
+                            pbmpQ.Dispose()
                             If pTile.Location.X > plTileRight Then plTileRight = pTile.Location.X
                             If pTile.Location.Y > plTileHeight Then plTileHeight = pTile.Location.Y
 
@@ -1225,6 +1240,7 @@ Public Class formMain
                     End If
 
                 Next pPosition
+                pbmp.Dispose()
 
                 'Write the data to data file
                 Call WriteCharacterData(pcharCharacter)
