@@ -68,7 +68,7 @@ Public Class formMain
         Dim myNewPicBox As PictureBox
         ' This is a fixed pool of 111 boxes, picPosition0 to picPosition110. DrawPosition reuses
         ' them and hides the unused ones, so a position can show at most 111 tiles.
-        For i = 0 To 110
+        For i = 0 To gcintNumPositionTiles
             myNewPicBox = New PictureBox
             myNewPicBox.Name = "picPosition" & i
             myNewPicBox.Margin = New Padding(0, 0, 0, 0)
@@ -285,7 +285,7 @@ Public Class formMain
                           "ROM: " & gstrROMFilePath
                 gstrROMFilePath = myOFD.FileName
 
-                gkeyRegistry.SetValue("ROMFilepath", myOFD.FileName)
+                gkeyRegistry.SetValue(gcstrKeyROM, myOFD.FileName)
 
                 Call InitROMData()
 
@@ -558,7 +558,7 @@ Public Class formMain
         ' Skipped during a ROM load, so the registry keeps the user's last choice and the redraw
         ' happens once afterwards.
         If (gbolOpeningROM = False) Then
-            gkeyRegistry.SetValue("LastPosition", cboPosition.SelectedIndex)
+            gkeyRegistry.SetValue(gcstrKeyLastPosition, cboPosition.SelectedIndex)
             Call DrawPosition()
         End If
 
@@ -599,7 +599,7 @@ Public Class formMain
         txtTileNumber.Text = ""
 
         If (gbolOpeningROM = False) Then
-            gkeyRegistry.SetValue("LastCharacter", cboCharacter.SelectedIndex)
+            gkeyRegistry.SetValue(gcstrKeyLastCharacter, cboCharacter.SelectedIndex)
             Call DrawPosition()
         End If
         mbolColorSelected = False
@@ -648,7 +648,7 @@ Public Class formMain
         picSelectedColor.BackColor = Control.DefaultBackColor
 
         If (gbolOpeningROM = False) Then
-            gkeyRegistry.SetValue("LastPalette", cboPalette.SelectedIndex)
+            gkeyRegistry.SetValue(gcstrKeyLastPalette, cboPalette.SelectedIndex)
             Call DrawPosition()
         End If
     End Sub
@@ -776,7 +776,7 @@ Public Class formMain
     '############################################################
     Private Sub chkSpriteGrid_CheckedChanged(sender As Object, e As EventArgs) Handles chkSpriteGrid.CheckedChanged
         gbolSpriteGrid = chkSpriteGrid.Checked
-        gkeyRegistry.SetValue("SpriteGrid", gbolSpriteGrid)
+        gkeyRegistry.SetValue(gcstrKeySpriteGrid, gbolSpriteGrid)
 
         ' ReadRegistry sets this box before any ROM is loaded, so nothing is drawn then.
         If (gbolLoading = False) Then
@@ -892,7 +892,7 @@ Public Class formMain
             Dim i As Integer
             ' Each BringToFront puts a box on top, so counting down from 110 leaves tile 0
             ' frontmost.
-            For i = 110 To 0 Step -1
+            For i = gcintNumPositionTiles To 0 Step -1
                 CType(grpPosition.Controls("picposition" & i), PictureBox).BringToFront()
             Next
 
@@ -900,7 +900,7 @@ Public Class formMain
 
         ' Unused boxes are cleared and moved to -100,-100, so tiles from a larger previous
         ' position do not stay on screen.
-        For i As Long = pintTile To 110
+        For i As Long = pintTile To gcintNumPositionTiles
             Dim pPic As PictureBox = CType(grpPosition.Controls("PicPosition" & i), PictureBox)
             pPic.Image = Nothing
             pPic.Location = New Point(-100, -100)
@@ -992,22 +992,22 @@ Public Class formMain
 #Region " Registry "
 
     Public Sub ReadRegistry()
-        gkeyRegistry = My.Computer.Registry.CurrentUser.OpenSubKey("Software\Microsoft\VB.NET\SF2 Turbo Editor", True)
+        gkeyRegistry = My.Computer.Registry.CurrentUser.OpenSubKey(gcstrRegistryRoot, True)
 
         If (gkeyRegistry Is Nothing) Then
-            gkeyRegistry = My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\VB.NET\SF2 Turbo Editor")
+            gkeyRegistry = My.Computer.Registry.CurrentUser.CreateSubKey(gcstrRegistryRoot)
         End If
 
         ' Missing values come back as Nothing and convert to 0 or False, so a first run starts at
         ' index 0 with the grid off.
-        gstrROMFilePath = gkeyRegistry.GetValue("ROMFilepath")
+        gstrROMFilePath = gkeyRegistry.GetValue(gcstrKeyROM)
         ' SpriteGrid is saved from a Boolean, which the registry stores as the text "True" or
         ' "False". The conversion here reads it back.
-        gbolSpriteGrid = gkeyRegistry.GetValue("SpriteGrid")
+        gbolSpriteGrid = gkeyRegistry.GetValue(gcstrKeySpriteGrid)
 
-        mintLastCharacterIndex = gkeyRegistry.GetValue("LastCharacter")
-        mintLastPositionIndex = gkeyRegistry.GetValue("LastPosition")
-        mintLastPaletteIndex = gkeyRegistry.GetValue("LastPalette")
+        mintLastCharacterIndex = gkeyRegistry.GetValue(gcstrKeyLastCharacter)
+        mintLastPositionIndex = gkeyRegistry.GetValue(gcstrKeyLastPosition)
+        mintLastPaletteIndex = gkeyRegistry.GetValue(gcstrKeyLastPalette)
 
         ' This raises chkSpriteGrid_CheckedChanged, which writes the value back. gbolLoading is
         ' still set, so there is no redraw.
@@ -1196,8 +1196,8 @@ Public Class formMain
             pbmp = Bitmap.FromFile(SFD.FileName)
 
             ' Only the 4096×2560 layout from the per-character export is accepted.
-            If (pbmp.Width <> 64 * 4 * 16) Or (pbmp.Height <> 64 * 4 * 10) Then
-                MsgBox("Import file is not the correct size (" & 64 * 4 * 16 & "," & 64 * 4 * 10 & ")" & vbCrLf & vbCrLf & _
+            If (pbmp.Width <> pintWidth * 16) Or (pbmp.Height <> pintHeight * 10) Then
+                MsgBox("Import file is not the correct size (" & pintWidth * 16 & "," & pintHeight * 10 & ")" & vbCrLf & vbCrLf & _
                        "imported image width: " & pbmp.Width & vbCrLf & _
                        "imported image height: " & pbmp.Height, 0)
                 pbmp.Dispose()
