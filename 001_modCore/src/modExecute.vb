@@ -138,7 +138,7 @@ Public Module modExecute
         tShellAndWait.tStart.cb = Len(tShellAndWait.tStart)
 
         lRetVal = CreateProcessA(0, tShellAndWait.sCommand, 0, 0, 1,
-                         NORMAL_PRIORITY_CLASS Or NORMAL_PRIORITY_CLASS, 0,
+                         NORMAL_PRIORITY_CLASS, 0,
                          0, tShellAndWait.tStart, tShellAndWait.tProcess)
 
         ' Each WaitForSingleObject call waits at most lMS. Any result other than WAIT_TIMEOUT,
@@ -186,7 +186,7 @@ Terminate:
     Public Function ShellAndWaitTerminate(ByVal tShellAndWait As udtShellAndWait) As Boolean
         Dim lRetVal As Long
 
-        lRetVal = TerminateProcess(tShellAndWait.tProcess.hProcess, "0")
+        lRetVal = TerminateProcess(tShellAndWait.tProcess.hProcess, 0)
         ' was there an error?
         If lRetVal Then
             'program terminated, so close the process handle

@@ -88,7 +88,7 @@ Public Module modFileDIR
     ''' </summary>
     Private Function CreateShortPath(ByRef pstrFullPath As String) As String
 
-        Dim strTmp As String, strTmpShort As String
+        Dim strTmpShort As String
         Dim longLen As Integer
 
         strTmpShort = New String(Chr(0), MAX_PATH)
@@ -243,7 +243,6 @@ Public Module modFileDIR
 
         Dim iSectCount As Integer
         Dim iSetCount As Integer
-        Dim strValue As String
         Dim strINI As String
         Dim sSections() As String
         Dim sLines() As String

@@ -175,7 +175,7 @@ Public Module modPicture
 
         'draw
         rectPseudoSource = New Rectangle(0, 0, bmpSource.Width, bmpSource.Height)
-        rectSource = CType(rectPseudoSource, RectangleF)
+        rectSource = rectPseudoSource
 
         ' Zoom 4 puts the origin at (-3,-3), so the padded top row and left column fall partly off
         ' the canvas. The drawn area is (Width+1)*4 by (Height+1)*4.
@@ -273,7 +273,7 @@ Public Module modPicture
             Return inStream.ToArray()
         Finally
             If Not inStream Is Nothing Then
-                CType(inStream, IDisposable).Dispose()
+                inStream.Dispose()
             End If
         End Try
 

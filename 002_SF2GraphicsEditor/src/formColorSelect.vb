@@ -1,6 +1,3 @@
-Imports modCore.Constants
-Imports modCore.Structures
-
 ''' <summary>
 ''' Color picker for one 15-bit palette entry; each channel is edited on a 0–31 scale.
 ''' </summary>

@@ -157,7 +157,7 @@ Public Class formMain
         Dim pfr As PictureBox = CType(sender, PictureBox)
         ' "picPosition" is 11 characters, so the rest of the name is the box index, e.g.
         ' "picPosition17" gives 17.
-        mintTileIndex = CInt(Strings.Right(pfr.Name, Len(CType(sender, PictureBox).Name) - 11))
+        mintTileIndex = CInt(Strings.Right(pfr.Name, Len(pfr.Name) - 11))
 
         ' Tag is built in DrawPosition as space-separated "key:value" pairs in a fixed order. This
         ' parser relies on that order and on the "$" before the tile number, which is dropped
@@ -184,8 +184,8 @@ Public Class formMain
 
         ' DrawPosition places each box at five times the tile location, so dividing by 5 recovers
         ' the location.
-        txtTileX.Text = CType(sender, PictureBox).Location.X / 5
-        txtTileY.Text = CType(sender, PictureBox).Location.Y / 5
+        txtTileX.Text = pfr.Location.X / 5
+        txtTileY.Text = pfr.Location.Y / 5
 
         mbolSelectingPic = False
 
@@ -684,10 +684,10 @@ Public Class formMain
                     bol2 = (pbytPaletteIndex And 4) <> 0
                     bol3 = (pbytPaletteIndex And 8) <> 0
 
-                    areadBytes(2 * y) += IIf(CBool(bol0), 2 ^ x, 0)
-                    areadBytes(2 * y + 1) += IIf(CBool(bol1), 2 ^ x, 0)
-                    areadBytes(16 + 2 * y) += IIf(CBool(bol2), 2 ^ x, 0)
-                    areadBytes(16 + 2 * y + 1) += IIf(CBool(bol3), 2 ^ x, 0)
+                    areadBytes(2 * y) += IIf(bol0, 2 ^ x, 0)
+                    areadBytes(2 * y + 1) += IIf(bol1, 2 ^ x, 0)
+                    areadBytes(16 + 2 * y) += IIf(bol2, 2 ^ x, 0)
+                    areadBytes(16 + 2 * y + 1) += IIf(bol3, 2 ^ x, 0)
                 Next y
             Next x
 
@@ -792,7 +792,6 @@ Public Class formMain
 
     Private Sub DrawPosition()
         Dim pbmpPiece As Bitmap, pintTile As Integer = 0, i2 As Integer = 1
-        Dim pCenter As Point
         For Each pSprite In gCharacters.Item(mintCharacterIndex).Positions.Item(mintPositionIndex).Sprites
             i2 = 1
             For Each pTile In pSprite.Tiles
@@ -932,7 +931,7 @@ Public Class formMain
         Dim pcolorPattern As Color = picSelectedColor.BackColor
         Dim pbmpPattern As Bitmap = picEdit.Image
         Dim pintSnap As Integer = 30
-        Dim pint1 As Integer, pint2 As Integer, pintx3 As Integer, pinty3 As Integer, i As Integer, y As Integer
+        Dim pint1 As Integer, pint2 As Integer, i As Integer, y As Integer
         If pbmpPattern Is Nothing Then Exit Sub
 
         ' Snaps to the 30-pixel cell of one tile pixel: X = 95 gives Int(3.17) * 30 = 90, and
@@ -1262,7 +1261,6 @@ Public Class formMain
     Private Sub txtTileX_TextChanged(sender As Object, e As EventArgs) Handles txtTileX.TextChanged
         If (IsNumeric(txtTileX.Text)) Then
 
-            Dim twhere As Integer = CInt(txtTileX.Text)
             Dim pSprite As clsSprite
 
 
@@ -1307,7 +1305,6 @@ Public Class formMain
 
     Private Sub txtTileY_TextChanged(sender As Object, e As EventArgs) Handles txtTileY.TextChanged
         If (IsNumeric(txtTileY.Text)) Then
-            Dim twhere As Integer = CInt(txtTileY.Text)
             Dim pSprite As clsSprite
             If mbolSelectingPic = False Then
 

@@ -120,7 +120,6 @@ Module modCharacters
     Private Function ReadPositionAddresses(ByVal pintHeaderAddress As Integer) As Integer()
         'given an 0 based offset to a table for a positions graphics returns
         'the graphics to use for a character, offset to its address
-        Dim intIndentifier As Integer
         Dim intTmpAddress As Integer
         Dim intIndex As Integer
         Dim intQuantity As Integer
