@@ -110,9 +110,9 @@ Public Class clsPosition
     ''' <summary>
     ''' Sprite at a tile index
     ''' </summary>
-    ''' <param name="plngSpriteIndex">Tile index</param>
+    ''' <param name="plngTileIndex">Tile index</param>
     ''' <returns>Sprite holding the tile at the specified tile index</returns>
-    Public Function GetSprite(ByVal plngSpriteIndex As Long) As clsSprite
+    Public Function GetSprite(ByVal plngTileIndex As Long) As clsSprite
         ' The argument is a tile index, counted as in Tiles, not a sprite index. With sprites of 3
         ' and 2 tiles, index 4 returns the second sprite. A sprite with no tiles is never
         ' returned.
@@ -120,7 +120,7 @@ Public Class clsPosition
 
         For Each objSprite As clsSprite In Me.clstSprites
             For Each objTile As clsTile In objSprite.Tiles
-                If lngCount = plngSpriteIndex Then Return objSprite
+                If lngCount = plngTileIndex Then Return objSprite
                 lngCount += 1
             Next
         Next

@@ -801,19 +801,19 @@ Public Class formMain
                 ' the same boxes.
                 Dim pPic As PictureBox = grpPosition.Controls.Item("picPosition" & pintTile)
 
-                Dim pLinkedList As List(Of Color)
+                Dim pclrPalette As List(Of Color)
                 Select Case mintPaletteIndex
                     Case 0
-                        pLinkedList = gCharacters.Item(mintCharacterIndex).PaletteA
+                        pclrPalette = gCharacters.Item(mintCharacterIndex).PaletteA
                     Case 1
-                        pLinkedList = gCharacters.Item(mintCharacterIndex).PaletteB
+                        pclrPalette = gCharacters.Item(mintCharacterIndex).PaletteB
                     Case 2
-                        pLinkedList = gCharacters.Item(mintCharacterIndex).PaletteC
+                        pclrPalette = gCharacters.Item(mintCharacterIndex).PaletteC
                     Case Else
-                        pLinkedList = gCharacters.Item(mintCharacterIndex).PaletteA
+                        pclrPalette = gCharacters.Item(mintCharacterIndex).PaletteA
                 End Select
 
-                pbmpPiece = ConvertDatatoTile(pTile, pLinkedList)
+                pbmpPiece = ConvertDatatoTile(pTile, pclrPalette)
                 pPic.Image = modCore.modPicture.ResizeImagePixelatedTrue(pbmpPiece, 5)
                 pbmpPiece.Dispose()
 
@@ -1089,7 +1089,7 @@ Public Class formMain
     Private Sub mnuToolsExportSpriteSheetsPerCharacter_Click(sender As Object, e As EventArgs) Handles mnuToolsExportSpriteSheetsPerCharacter.Click
         Dim function_result As DialogResult
         Dim pintWidth As Integer = 64 * 4, pintHeight As Integer = 64 * 4
-        Dim SFD As New FolderBrowserDialog
+        Dim FBD As New FolderBrowserDialog
         Dim pColor As Color
         Dim exportBitmap As Bitmap
         Dim pgrfx As Drawing.Graphics
@@ -1097,8 +1097,8 @@ Public Class formMain
         Dim pbrush As New SolidBrush(Color.Black)
         Dim ppen As New Pen(pbrush, 1)
 
-        function_result = SFD.ShowDialog()
-        If function_result = Windows.Forms.DialogResult.OK And Not SFD.SelectedPath = "" Then
+        function_result = FBD.ShowDialog()
+        If function_result = Windows.Forms.DialogResult.OK And Not FBD.SelectedPath = "" Then
             For Each pCharacter In gCharacters
                 ' There is one 256×256 cell per position, in 16 columns by 10 rows (4096×2560, 160
                 ' cells). The import checks for this exact size.
@@ -1114,7 +1114,7 @@ Public Class formMain
                     New Rectangle(x, y, pintWidth, pintHeight))
 
                     For Each pSprite In pPosition.Sprites
-                        Dim v As Point = pSprite.SpriteData.Center
+                        Dim pCenter As Point = pSprite.SpriteData.Center
                         For Each pTile In pSprite.Tiles
                             pbmpTile = ConvertDatatoTile(pTile, pCharacter.PaletteA)
 
@@ -1124,12 +1124,12 @@ Public Class formMain
                                     ' The sprite centre is placed at the cell centre. For example,
                                     ' cell (256, 0), centre (40, 60) and a tile at (32, 48) draw
                                     ' from (376, 116).
-                                    pColor = exportBitmap.GetPixel(x + pintWidth / 2 - v.X + pTile.Location.X + tx, y + pintHeight / 2 - v.Y + pTile.Location.Y + ty)
+                                    pColor = exportBitmap.GetPixel(x + pintWidth / 2 - pCenter.X + pTile.Location.X + tx, y + pintHeight / 2 - pCenter.Y + pTile.Location.Y + ty)
                                     ' Pixels in palette A's colour 0 may also be overwritten, so a
                                     ' later tile can cover an earlier tile's colour-0 pixels. The
                                     ' black cell border stays unless colour 0 is black.
                                     If (pColor = Color.FromArgb(0, 0, 0, 0)) Or (pColor = pCharacter.PaletteA(0)) Then
-                                        exportBitmap.SetPixel(x + pintWidth / 2 - v.X + pTile.Location.X + tx, y + pintHeight / 2 - v.Y + pTile.Location.Y + ty, pbmpTile.GetPixel(tx, ty))
+                                        exportBitmap.SetPixel(x + pintWidth / 2 - pCenter.X + pTile.Location.X + tx, y + pintHeight / 2 - pCenter.Y + pTile.Location.Y + ty, pbmpTile.GetPixel(tx, ty))
 
                                     End If
 
@@ -1149,7 +1149,7 @@ Public Class formMain
                 Next
                 ' The file is named after the character, and the import finds the character by
                 ' that name.
-                exportBitmap.Save(IO.Path.Combine(SFD.SelectedPath, pCharacter.CharacterName & ".bmp"))
+                exportBitmap.Save(IO.Path.Combine(FBD.SelectedPath, pCharacter.CharacterName & ".bmp"))
                 pgrfx.Dispose()
                 exportBitmap.Dispose()
 
@@ -1168,21 +1168,21 @@ Public Class formMain
     '############################################################
     Private Sub mnuToolsImportCharacterSpriteSheet_Click(sender As Object, e As EventArgs) Handles mnuToolsImportCharacterSpriteSheet.Click
         Dim function_result As DialogResult
-        Dim SFD As New OpenFileDialog
+        Dim OFD As New OpenFileDialog
         Dim pbmp As Bitmap
 
         Dim pintWidth As Integer = 64 * 4, pintHeight As Integer = 64 * 4
         Dim pcharCharacter As clsCharacter = Nothing
-        Dim area0 As System.Drawing.Color()
+        Dim aColorMap As System.Drawing.Color()
 
-        function_result = SFD.ShowDialog()
+        function_result = OFD.ShowDialog()
 
         If (function_result = Windows.Forms.DialogResult.OK) Then
             'Figure out which character we are importing
             For Each curCharacter In gCharacters
                 ' The part of the file name before the first dot must equal a CharacterName
                 ' exactly, as the per-character export writes it.
-                If (curCharacter.CharacterName = Split(IO.Path.GetFileName(SFD.FileName), ".")(0)) Then
+                If (curCharacter.CharacterName = Split(IO.Path.GetFileName(OFD.FileName), ".")(0)) Then
                     pcharCharacter = curCharacter : Exit For
                 End If
             Next curCharacter
@@ -1192,7 +1192,7 @@ Public Class formMain
             End If
 
             'Check file size
-            pbmp = Bitmap.FromFile(SFD.FileName)
+            pbmp = Bitmap.FromFile(OFD.FileName)
 
             ' Only the 4096×2560 layout from the per-character export is accepted.
             If (pbmp.Width <> pintWidth * 16) Or (pbmp.Height <> pintHeight * 10) Then
@@ -1210,20 +1210,20 @@ Public Class formMain
                 Dim plTileHeight As Integer = 0     'used for digetermining where top of sprite starts
                 Dim plTileRight As Integer
                 For Each pPosition In pcharCharacter.Positions
-                    ReDim area0(15)
+                    ReDim aColorMap(15)
                     plTileRight = 0
                     For Each pSprite In pPosition.Sprites
-                        Dim v As Point = pSprite.SpriteData.Center
+                        Dim pCenter As Point = pSprite.SpriteData.Center
                         For Each pTile In pSprite.Tiles
 
                             ' Cells and centring step exactly as in the export, so each tile reads
                             ' back the 8×8 square it was drawn to.
-                            Dim pbmpQ As Bitmap = modCore.modPicture.ImageSubset(pbmp, New Rectangle(0, 0, 8, 8), _
-                                    New Rectangle(x + pintWidth / 2 - v.X + pTile.Location.X, _
-                                                  y + pintHeight / 2 - v.Y + pTile.Location.Y, 8, 8))
+                            Dim pbmpTile As Bitmap = modCore.modPicture.ImageSubset(pbmp, New Rectangle(0, 0, 8, 8), _
+                                    New Rectangle(x + pintWidth / 2 - pCenter.X + pTile.Location.X, _
+                                                  y + pintHeight / 2 - pCenter.Y + pTile.Location.Y, 8, 8))
 
-                            WriteTiletoData(pTile, pbmpQ, pcharCharacter.PaletteA, area0)
-                            pbmpQ.Dispose()
+                            WriteTiletoData(pTile, pbmpTile, pcharCharacter.PaletteA, aColorMap)
+                            pbmpTile.Dispose()
                             If pTile.Location.X > plTileRight Then plTileRight = pTile.Location.X
                             If pTile.Location.Y > plTileHeight Then plTileHeight = pTile.Location.Y
 
@@ -1269,7 +1269,7 @@ Public Class formMain
                 If pSprite Is Nothing = False Then
 
                     'Write data back to ROM
-                    Dim ptemp_2 As Integer = gabytFileData(pSprite.SpriteData.MemoryAddress)
+                    Dim pintOldX As Integer = gabytFileData(pSprite.SpriteData.MemoryAddress)
                     Dim ptemp As Integer
 
                     ' Example of the wrap to a signed byte: last value 10, new value 5 gives -5,
@@ -1280,7 +1280,7 @@ Public Class formMain
 
                     ' Byte 0 of the sprite record moves against the step, while the Y handler adds
                     ' its step to byte 1. An X byte of &H20 with a step of -5 becomes &H25.
-                    ptemp = (ptemp_2 - ptemp) And &HFF
+                    ptemp = (pintOldX - ptemp) And &HFF
                     gabytFileData(pSprite.SpriteData.MemoryAddress) = CByte(ptemp)
 
                     'Adjust origianl to X value
@@ -1310,7 +1310,7 @@ Public Class formMain
 
                 pSprite = gCharacters.Item(mintCharacterIndex).Positions.Item(mintPositionIndex).GetSprite(mintTileIndex)
                 If pSprite Is Nothing = False Then
-                    Dim ptemp_2 As UShort = gabytFileData(pSprite.SpriteData.MemoryAddress + 1)
+                    Dim puhtOldY As UShort = gabytFileData(pSprite.SpriteData.MemoryAddress + 1)
                     Dim ptemp As Integer
 
                     ptemp = CInt(txtTileY.Text - mintLastTileY)   ' change (difference from what it was to what it is)
@@ -1319,7 +1319,7 @@ Public Class formMain
 
                     ' Example: a Y byte of &H20 with a step of -5 becomes &H1B. The And &HFF wraps
                     ' 0 - 1 to &HFF.
-                    ptemp = (ptemp_2 + ptemp) And &HFF
+                    ptemp = (puhtOldY + ptemp) And &HFF
                     gabytFileData(pSprite.SpriteData.MemoryAddress + 1) = CByte(ptemp)
 
                     'Adjust origianl to Y value

@@ -52,21 +52,21 @@ Module modCharacters
                 Dim bolMultiTile As Boolean = (objData.Attribute And 1) = 1
                 ' X runs flipped, as produced by ReadCharacterSpriteData, so the next tile column
                 ' sits at X - 8.
-                Dim sbytX As Int16 = objData.X
+                Dim shtX As Int16 = objData.X
                 ' A 16x16 object uses Tile and Tile + 1, then Tile + 16 and Tile + 17 one tile row
                 ' down, so Tile must be at most 238 to stay within the 256 slots. Mirroring swaps
                 ' the columns or rows, not the tile numbers.
-                Dim sbytY As Int16 = objData.Y
+                Dim shtY As Int16 = objData.Y
                 'Create the tiles for this sprite
                 If bolMultiTile Then
                     'Create the 4 associated tiles
-                    lstTiles.Add(New clsTile(New Point(IIf(bolMirrorHorizontal, sbytX - 8, sbytX), IIf(bolMirrorVertical, sbytY + 8, sbytY)), objData.Tile, lstGraphics(intPosition)(objData.Tile), bolMirrorHorizontal, bolMirrorVertical))
-                    lstTiles.Add(New clsTile(New Point(IIf(bolMirrorHorizontal, sbytX, sbytX - 8), IIf(bolMirrorVertical, sbytY + 8, sbytY)), objData.Tile + 1, lstGraphics(intPosition)(objData.Tile + 1), bolMirrorHorizontal, bolMirrorVertical))
-                    lstTiles.Add(New clsTile(New Point(IIf(bolMirrorHorizontal, sbytX - 8, sbytX), IIf(bolMirrorVertical, sbytY, sbytY + 8)), objData.Tile + 16, lstGraphics(intPosition)(objData.Tile + 16), bolMirrorHorizontal, bolMirrorVertical))
-                    lstTiles.Add(New clsTile(New Point(IIf(bolMirrorHorizontal, sbytX, sbytX - 8), IIf(bolMirrorVertical, sbytY, sbytY + 8)), objData.Tile + 17, lstGraphics(intPosition)(objData.Tile + 17), bolMirrorHorizontal, bolMirrorVertical))
+                    lstTiles.Add(New clsTile(New Point(IIf(bolMirrorHorizontal, shtX - 8, shtX), IIf(bolMirrorVertical, shtY + 8, shtY)), objData.Tile, lstGraphics(intPosition)(objData.Tile), bolMirrorHorizontal, bolMirrorVertical))
+                    lstTiles.Add(New clsTile(New Point(IIf(bolMirrorHorizontal, shtX, shtX - 8), IIf(bolMirrorVertical, shtY + 8, shtY)), objData.Tile + 1, lstGraphics(intPosition)(objData.Tile + 1), bolMirrorHorizontal, bolMirrorVertical))
+                    lstTiles.Add(New clsTile(New Point(IIf(bolMirrorHorizontal, shtX - 8, shtX), IIf(bolMirrorVertical, shtY, shtY + 8)), objData.Tile + 16, lstGraphics(intPosition)(objData.Tile + 16), bolMirrorHorizontal, bolMirrorVertical))
+                    lstTiles.Add(New clsTile(New Point(IIf(bolMirrorHorizontal, shtX, shtX - 8), IIf(bolMirrorVertical, shtY, shtY + 8)), objData.Tile + 17, lstGraphics(intPosition)(objData.Tile + 17), bolMirrorHorizontal, bolMirrorVertical))
                 Else
                     'Only 1 tile for this sprite
-                    lstTiles.Add(New clsTile(New Point(sbytX, sbytY), objData.Tile, lstGraphics(intPosition)(objData.Tile), bolMirrorHorizontal, bolMirrorVertical))
+                    lstTiles.Add(New clsTile(New Point(shtX, shtY), objData.Tile, lstGraphics(intPosition)(objData.Tile), bolMirrorHorizontal, bolMirrorVertical))
                 End If
                 ' The sprite keeps the address of its first tile; an unset slot reads as 0.
                 lstSprites.Add(New clsSprite(objData, lstGraphics(intPosition)(objData.Tile), lstTiles))
@@ -158,8 +158,8 @@ Module modCharacters
         'The game draws a sprite by loading data from a list of offsets in the header which point
         'to graphic and location data.
         Dim bytAttribute As Byte
-        Dim bytY As Int16
-        Dim bytX As Int16
+        Dim shtY As Int16
+        Dim shtX As Int16
         Dim bytTile As Byte
         Dim intDataAddress As Integer
         Dim intQuantity As Integer
@@ -190,17 +190,17 @@ Module modCharacters
 
             'Each sprite is defined in 4 bytes containing the x, y, tileindex & attributes
             For intIndex As Integer = 1 To intQuantity Step 1
-                bytX = gabytFileData(intDataAddress)
+                shtX = gabytFileData(intDataAddress)
                 ' Flips the X axis and shifts it so the largest offset lands at 16. For example,
                 ' with a maximum of 8, an offset of -16 gives 40.
-                bytX = intXMax + 16 - IIf(bytX > 127, bytX - 256, bytX)
-                bytY = gabytFileData(intDataAddress + 1)
+                shtX = intXMax + 16 - IIf(shtX > 127, shtX - 256, shtX)
+                shtY = gabytFileData(intDataAddress + 1)
                 ' Shifts Y so the smallest offset lands at 8.
-                bytY = 8 - intYMin + IIf(bytY > 127, bytY - 256, bytY)
+                shtY = 8 - intYMin + IIf(shtY > 127, shtY - 256, shtY)
                 bytTile = gabytFileData(intDataAddress + 2)
                 bytAttribute = gabytFileData(intDataAddress + 3)
                 ' Every sprite carries the same extent, that of its whole position.
-                lstSprites.Add(New clsSpriteData(intDataAddress, bytX, bytY, bytTile, bytAttribute, New Point(intXMax - intXMin, intYMax - intYMin)))
+                lstSprites.Add(New clsSpriteData(intDataAddress, shtX, shtY, bytTile, bytAttribute, New Point(intXMax - intXMin, intYMax - intYMin)))
                 intDataAddress += 4
             Next
             lstPositions.Add(lstSprites)
