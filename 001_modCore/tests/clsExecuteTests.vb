@@ -14,7 +14,7 @@ Public Class clsExecuteTests
     End Function
 
     <Fact>
-    Public Sub M1_ShellAndWaitWaitsAndLogs()
+    Public Sub ShellAndWaitWaitsAndLogs()
         Dim strFolder As String = NewFolder()
         Dim strOut As String = IO.Path.Combine(strFolder, "out.txt"), strLog As String = IO.Path.Combine(strFolder, "log.txt")
         Dim tShell As New udtShellAndWait With {.sCommand = "sleep 1; echo done > '" & strOut & "'", .lMilliseconds = 100, .bLogFile = True, .sLogFile = strLog}
@@ -33,7 +33,7 @@ Public Class clsExecuteTests
     End Sub
 
     <Fact>
-    Public Sub M1_ShellAndWaitTerminateEndsTheCommand()
+    Public Sub ShellAndWaitTerminateEndsTheCommand()
         Dim strOut As String = IO.Path.Combine(NewFolder(), "out.txt")
         mtShell = New udtShellAndWait With {.sCommand = "sleep 3; echo done > '" & strOut & "'", .lMilliseconds = 100}
         Dim thrWait As New Thread(Sub() ShellAndWait(mtShell))
@@ -47,7 +47,7 @@ Public Class clsExecuteTests
     End Sub
 
     <Fact>
-    Public Sub M2_ConnectToWebSiteOpensTheBrowserFound()
+    Public Sub ConnectToWebSiteOpensTheBrowserFound()
         Dim strFolder As String = NewFolder()
         Dim strBrowser As String = IO.Path.Combine(strFolder, "browser"), strURL As String = IO.Path.Combine(strFolder, "url.txt")
         IO.File.WriteAllText(strBrowser, "#!/bin/sh" & vbLf & "echo ""$1"" > '" & strURL & "'" & vbLf)

@@ -6,7 +6,7 @@ Imports modCore.modFileDIR
 Public Class clsFileDIRTests
 
     <Fact>
-    Public Sub M3_FilesAndPaths()
+    Public Sub FilesAndPaths()
         Dim strFolder As String = clsExecuteTests.NewFolder()
         Dim strFile As String = IO.Path.Combine(strFolder, "data.bin")
         IO.File.WriteAllBytes(strFile, {65, 0, 66, 10})
@@ -34,7 +34,7 @@ Public Class clsFileDIRTests
     End Function
 
     <Fact>
-    Public Sub M4_ReadINIAndGetINIData()
+    Public Sub ReadINIAndGetINIData()
         Dim objINI As clsError = ReadText("; top" & vbCrLf & "[Main]" & vbCrLf & "Name=Ken" & vbCrLf & vbCrLf & "[Other]" & vbCrLf & "Name=Ryu" & vbCrLf)
         Assert.False(objINI.HasError)
         Dim lstSections As List(Of clsINISection) = objINI.ReturnData
@@ -47,7 +47,7 @@ Public Class clsFileDIRTests
     End Sub
 
     <Fact>
-    Public Sub M4_ReadINIErrors()
+    Public Sub ReadINIErrors()
         For Each strCase As String() In {
             New String() {"Name=Ken", "INI File corrupt.  No sections found."},
             New String() {"[Main" & vbCrLf & "Name=Ken", "INI File corrupt.  Section header missing ]"},

@@ -16,7 +16,7 @@ Public Class clsPictureTests
     End Function
 
     <Fact>
-    Public Sub M5_ResizeImages()
+    Public Sub ResizeImages()
         Dim bmp As Bitmap = Checkered(800, 600)
         Assert.Equal(New Size(400, 300), ResizeImage(bmp, 0.5).Size)
         Assert.Equal(New Size(30, 20), ResizeImage(bmp, 30, 20).Size)
@@ -35,7 +35,7 @@ Public Class clsPictureTests
     End Sub
 
     <Fact>
-    Public Sub M6_ImageData()
+    Public Sub ImageData()
         Dim bmp As Bitmap = Checkered(6, 4)
         Dim bmpPart As Bitmap = ImageSubset(bmp, New Rectangle(0, 0, 2, 2), New Rectangle(3, 1, 2, 2))
         Assert.Equal(New Size(2, 2), bmpPart.Size)
@@ -52,7 +52,7 @@ Public Class clsPictureTests
     End Sub
 
     <Fact>
-    Public Sub M7_ColoursAndPixels()
+    Public Sub ColoursAndPixels()
         Assert.Equal(Color.FromArgb(255, 20, 20, 20), ColortoGrayScale(Color.FromArgb(0, 10, 20, 31)))
         Dim bmpGray As Bitmap = ImageToGrayScale(Checkered(2, 2))
         Assert.Equal(Color.FromArgb(255, 80, 80, 80), bmpGray.GetPixel(0, 0))
@@ -74,7 +74,7 @@ Public Class clsPictureTests
     End Sub
 
     <Fact>
-    Public Sub M8_PositionDistancesAndEquals()
+    Public Sub PositionDistancesAndEquals()
         Dim posOrigin As New clsPosition(0, 0, 0)
         Assert.Equal(5.0F, posOrigin.Distance_2D(New clsPosition(3, 4, 9)))
         Assert.Equal(7.2111, posOrigin.Distance_2D(New clsPosition(3, 4, 0), New clsPosition(2, 1, 1)), 4)

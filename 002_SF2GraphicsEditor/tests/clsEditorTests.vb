@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The editor's jobs, through formMain as the program starts it, on the image clsTestROM builds.
+''' The editor at work, through formMain as the program starts it, on the image clsTestROM builds.
 ''' </summary>
 Public Class clsEditorTests
 
@@ -44,7 +44,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E1_StartRestoresTheStoredSettingsAndImage()
+    Public Sub StartRestoresTheStoredSettingsAndImage()
         Dim strROM As String = clsTestROM.WriteFile()
         Dim lstMessages As New List(Of String)
         Using frm As formMain = StartEditor(strROM, 8, 3, 2, True, lstMessages)
@@ -65,7 +65,7 @@ Public Class clsEditorTests
     End Function
 
     <Fact>
-    Public Sub E2_OpenDialogLoadsTheImage()
+    Public Sub OpenDialogLoadsTheImage()
         Dim strROM As String = clsTestROM.WriteFile()
         Registry.CurrentUser.CreateSubKey(gcstrRegistryRoot).SetValue(gcstrKeyROM, strROM & ".gone")
         Using frm As formMain = ShowEditor(Sub(f) clsDialogAnswerer.ChoosePath(f, strROM))
@@ -83,7 +83,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E2_ImageOfAnyOtherSizeHasA512ByteHeader()
+    Public Sub ImageOfAnyOtherSizeHasA512ByteHeader()
         Dim objPlain As formMain = StartEditor(clsTestROM.WriteFile())
         Dim abytTile As Byte() = gCharacters(2).Positions(1).Sprites(0).Tiles(3).Data
         Dim lstPalette As List(Of Color) = gCharacters(2).PaletteB
@@ -97,7 +97,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E2_PositionsListedAsPreviousShareItsGraphics()
+    Public Sub PositionsListedAsPreviousShareItsGraphics()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile())
             ' Sagat's position 4 lists tiles 16 and 17 only and takes 0 to 3 from position 3
             Dim objOwn As clsPosition = gCharacters(8).Positions(3), objShared As clsPosition = gCharacters(8).Positions(4)
@@ -110,7 +110,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E3_ChoicesDrawThePositionAndAreKept()
+    Public Sub ChoicesDrawThePositionAndAreKept()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile())
             frm.cboCharacter.SelectedIndex = 6
             frm.cboPosition.SelectedIndex = 2
@@ -144,7 +144,7 @@ Public Class clsEditorTests
     End Function
 
     <Fact>
-    Public Sub E4_ClickingATileShowsItsDetails()
+    Public Sub ClickingATileShowsItsDetails()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile(), 2, 2)
             Dim objTile As clsTile = gCharacters(2).Positions(2)(0)
             Dim picTile As PictureBox = TileBox(frm, 0)
@@ -161,7 +161,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E5_PaintedTileIsCommittedToEveryTileAtItsAddress()
+    Public Sub PaintedTileIsCommittedToEveryTileAtItsAddress()
         ' Sagat's position 3 and 4 share tile 0
         Using frm As formMain = StartEditor(clsTestROM.WriteFile(), 8, 3)
             Dim objTile As clsTile = gCharacters(8).Positions(3)(0)
@@ -184,7 +184,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E5_PaintOffTheImageAndCommitWithNoTileDoNothing()
+    Public Sub PaintOffTheImageAndCommitWithNoTileDoNothing()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile(), 8, 3)
             Raise(TileBox(frm, 0), "OnClick", EventArgs.Empty)
             Raise(frm.tlpEditColorChoices.Controls("picEditColor5"), "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
@@ -203,7 +203,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E6_ColourDialogChangesThePaletteEntry()
+    Public Sub ColourDialogChangesThePaletteEntry()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile(), 4, 0, 2)
             Dim strClamped As String() = Nothing
             Using objAnswerer As New clsDialogAnswerer(
@@ -226,7 +226,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E7_MirrorBoxesSetTheAttributeBits()
+    Public Sub MirrorBoxesSetTheAttributeBits()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile(), 3)
             Dim objSprite As clsSprite = gCharacters(3).Positions(0).Sprites(1)
             Raise(TileBox(frm, 4), "OnClick", EventArgs.Empty)
@@ -242,7 +242,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E8_XAndYBoxesMoveTheSprite()
+    Public Sub XAndYBoxesMoveTheSprite()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile(), 5)
             Dim objSprite As clsSprite = gCharacters(5).Positions(0).Sprites(1)
             Raise(TileBox(frm, 4), "OnClick", EventArgs.Empty)
@@ -257,7 +257,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E9_SaveWritesTheImageAndReloadsIt()
+    Public Sub SaveWritesTheImageAndReloadsIt()
         Dim strROM As String = clsTestROM.WriteFile()
         Using frm As formMain = StartEditor(strROM, 7, 1)
             Dim intRecord As Integer = gCharacters(7).Positions(1).Sprites(0).SpriteData.MemoryAddress
@@ -277,7 +277,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E10_ExportFullSpriteSheet()
+    Public Sub ExportFullSpriteSheet()
         Dim strSheet As String = IO.Path.ChangeExtension(clsTestROM.WriteFile(), ".bmp")
         Using frm As formMain = StartEditor(IO.Path.ChangeExtension(strSheet, ".sfc"))
             Using objAnswerer As New clsDialogAnswerer(Sub(f) clsDialogAnswerer.ChoosePath(f, strSheet))
@@ -293,7 +293,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E13_AboutShowsTheAboutDialog()
+    Public Sub AboutShowsTheAboutDialog()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile())
             Dim strTitle As String = Nothing
             Using objAnswerer As New clsDialogAnswerer(
@@ -330,7 +330,7 @@ Public Class clsEditorTests
     End Function
 
     <Fact>
-    Public Sub E11_ExportSpriteSheetsPerCharacter()
+    Public Sub ExportSpriteSheetsPerCharacter()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile())
             Dim strFolder As String = ExportSheets(frm)
             Assert.Equal(gCharacters.Select(Function(c) c.CharacterName & ".bmp").OrderBy(Function(n) n), IO.Directory.GetFiles(strFolder).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(n) n))
@@ -343,7 +343,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E12_ImportedSheetRewritesThatCharactersTiles()
+    Public Sub ImportedSheetRewritesThatCharactersTiles()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile())
             Dim strSheet As String = IO.Path.Combine(ExportSheets(frm), "Ken.bmp")
             ' Ken's position 0, 8x8 sprite: two pixels to the next colour of palette A. Ryu, written
@@ -377,7 +377,7 @@ Public Class clsEditorTests
     End Sub
 
     <Fact>
-    Public Sub E12_ImportRefusesOtherNamesAndSizes()
+    Public Sub ImportRefusesOtherNamesAndSizes()
         Using frm As formMain = StartEditor(clsTestROM.WriteFile())
             Dim strFolder As String = IO.Path.GetDirectoryName(gstrROMFilePath)
             Dim abytBefore As Byte() = gabytFileData.Clone()

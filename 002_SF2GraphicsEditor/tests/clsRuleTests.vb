@@ -1,5 +1,5 @@
 ''' <summary>
-''' The tile and colour formats the editor's jobs rest on.
+''' The tile and colour formats the editor rests on.
 ''' </summary>
 Public Class clsRuleTests
     Protected Shared ReadOnly clstPalette As List(Of Color) = Enumerable.Range(0, 16).Select(Function(i) Color.FromArgb(255, i * 16, 255 - i * 16, 40)).ToList()
