@@ -168,7 +168,6 @@ Public Module modFileDIR
     ''' path with no backslash gives "". Forward slashes are not treated as separators.
     ''' </summary>
     Public Function GetContainingDirectory(ByVal pstrFilePath As String) As String
-        Dim strTest As String
         Dim iLast As Integer
         Dim iNext As Integer
         iNext = 0
@@ -181,8 +180,7 @@ Public Module modFileDIR
                 If iNext > 0 Then iLast = iNext
             Loop Until iNext = 0
             If iLast <> -1 And iLast > 0 Then
-                strTest = Left(pstrFilePath, iLast)
-                GetContainingDirectory = strTest
+                GetContainingDirectory = Left(pstrFilePath, iLast)
             Else
                 GetContainingDirectory = ""
             End If

@@ -197,15 +197,10 @@ Public Module modPicture
         ' add pintzoom pixels to pbmp
         ' to process pixel properly if no interpolation is used.
 
-        Dim rectSource As RectangleF
-        Dim rectDest As RectangleF
         Dim intX As Integer
         Dim intY As Integer
         Dim intX2 As Integer
         Dim intY2 As Integer
-
-        rectSource = New Rectangle(0, 0, pbmp.Width, pbmp.Height)
-        rectDest = New RectangleF(0, 0, pbmp.Width * pintZoom, pbmp.Height * pintZoom)
 
         ResizeImagePixelatedTrue = New Bitmap(pbmp.Width * pintZoom, pbmp.Height * pintZoom)
 

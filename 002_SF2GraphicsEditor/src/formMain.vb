@@ -5,7 +5,7 @@ Public Class formMain
 
 #Region "Properties and Variables"
 
-    Dim mintTileIndex As Integer, mintSpriteIndex As Integer, mintPositionIndex As Integer, mintCharacterIndex As Integer, mintPaletteIndex As Integer
+    Dim mintTileIndex As Integer, mintPositionIndex As Integer, mintCharacterIndex As Integer, mintPaletteIndex As Integer
     Dim mbolMouseDownOnPatternTile As Boolean, mbolColorSelected As Boolean
     Dim mintLastCharacterIndex As Integer, mintLastPositionIndex As Integer, mintLastPaletteIndex As Integer
     Dim mbolSelectingPic As Boolean
@@ -1207,11 +1207,8 @@ Public Class formMain
 
                 Dim x As Integer = 0
                 Dim y As Integer = 0
-                Dim plTileHeight As Integer = 0     'used for digetermining where top of sprite starts
-                Dim plTileRight As Integer
                 For Each pPosition In pcharCharacter.Positions
                     ReDim aColorMap(15)
-                    plTileRight = 0
                     For Each pSprite In pPosition.Sprites
                         Dim pCenter As Point = pSprite.SpriteData.Center
                         For Each pTile In pSprite.Tiles
@@ -1224,8 +1221,6 @@ Public Class formMain
 
                             WriteTiletoData(pTile, pbmpTile, pcharCharacter.PaletteA, aColorMap)
                             pbmpTile.Dispose()
-                            If pTile.Location.X > plTileRight Then plTileRight = pTile.Location.X
-                            If pTile.Location.Y > plTileHeight Then plTileHeight = pTile.Location.Y
 
                         Next pTile
                     Next pSprite

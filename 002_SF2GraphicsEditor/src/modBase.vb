@@ -140,9 +140,7 @@ Module modBase
     ''' to &amp;H3E0.
     ''' </summary>
     Public Function RGBtoSNES(ByVal pR As Byte, ByVal pG As Byte, ByVal pB As Byte) As UInt16
-        Dim intValue As UInt16 = 0
-        intValue = pR + pG * 32 + pB * 1024
-        Return intValue
+        Return pR + pG * 32 + pB * 1024
     End Function
     ''' <summary>
     ''' Each entry holds the character index as in InitCharacterData, a 0-based position, and the
